@@ -162,7 +162,7 @@ Module MathFunction
                 s2 = "(" & s2 & ")"
                 Fm = s1 & s2 & s3             'Fmを変形
 
-                c = (s1.Length + s2.Length) + 1
+                c = (s1.Length + s2.Length)
             Else
                 c += 1
 
