@@ -139,6 +139,42 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
+    Sub J9_SheetShowsTheProblemsAndCopiesOne()
+        Dim F = Main()
+        F.問題シートPToolStripMenuItem.PerformClick()
+        Dim Sheet = My.MyProject.Forms.FactorizeSheet
+        Dim Problems = IO.File.ReadAllLines(Application.StartupPath & "\Parts\FactorizeSheet.txt")
+        Dim Labels = Sheet.Controls.OfType(Of Label).ToList
+        Assert.Equal(Problems.Select(Function(P) P.Replace("-", "－")), Labels.Select(Function(L) L.Text))
+        Assert.True(Labels(10).Left > Labels(9).Right)
+        Assert.Equal(F.Left + F.Width, Sheet.Left)
+        Raise(Labels(11), "OnClick", EventArgs.Empty)
+        Sheet.Close()
+        Assert.Equal(Problems(11), F.TxtEq.Text)
+    End Sub
+
+    <Fact>
+    Sub J10_StartsTheKeyboardAtTheBottomLeft()
+        Dim F = Main()
+        F.ソフトウェアキーボードKToolStripMenuItem.PerformClick()
+        Dim Args = "SKFct.exe" & vbNullChar & F.Left & "," & (F.Top + F.Height) & vbNullChar
+        Dim Keyboard As Process = Nothing
+        For Try1 = 1 To 50
+            Keyboard = Process.GetProcesses.FirstOrDefault(Function(P) IO.File.Exists("/proc/" & P.Id & "/cmdline") AndAlso IO.File.ReadAllText("/proc/" & P.Id & "/cmdline").EndsWith(Args))
+            If Keyboard IsNot Nothing Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.NotNull(Keyboard)
+        Keyboard.Kill()
+    End Sub
+
+    <Fact>
+    Sub J11_TheManualShipsAsAPdf()
+        Dim Manual = IO.File.ReadAllBytes(Application.StartupPath & "\Parts\因数分解指南操作説明書.pdf")
+        Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(Manual, 0, 4))
+    End Sub
+
+    <Fact>
     Sub J12_ShowsTheVersion()
         Dim F = Main()
         Dim About = CType(Modal(Sub() F.バージョン情報AToolStripMenuItem.PerformClick()), AboutBox1)
