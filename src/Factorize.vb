@@ -250,6 +250,9 @@ C2:
         ' written in front of Fm without braces.
         If MathFunction.Make(CF) = NewStr Then
             Adv(Nm) = NewStr & "を元に戻します。"
+            Fm = Fm.Replace(NewStr, FormerStr)
+            MathFunction.Bracket(Fm)
+            MathFunction.CombineLikeTerms(Fm)
             RightAns(Nm) = Connect(FormerStr, Fm)
             Nm += 1
         Else
@@ -332,6 +335,8 @@ C2:
                         Dim F As String = GetCommonFactor(Q)
                         CF = MathFunction.Mlt(CF, F)
                         Fm = Remain(Q, F)
+                        RightAns(Nm) = Connect(CF, Fm)
+                        Nm += 1
                     Else
                         Fm = Q
                     End If
@@ -346,10 +351,12 @@ C2:
                     RightAns(Nm) = Connect(CF, P)
                     Nm += 1
                     If IsThereCommonFactor(P) Then
-                        Adv(Nm) = P & "の共通因数を今ある共通因数にかけます。"
+                        Adv(Nm) = MathFunction.Make(P) & "の共通因数を今ある共通因数にかけます。"
                         Dim F As String = GetCommonFactor(P)
                         CF = MathFunction.Mlt(CF, F)
                         Fm = Remain(P, F)
+                        RightAns(Nm) = Connect(CF, Fm)
+                        Nm += 1
                     Else
                         Fm = P
                     End If

@@ -9,6 +9,8 @@ Public Class RulesTests
     <InlineData("6x²+7x+2", "(2x+1)(3x+2) ; end", 0)>
     <InlineData("2x²-8", "2(x²-4) ; 2(x+2)(x-2) ; end", 1)>
     <InlineData("(x+1)²-4", "X²-4 ; (X+2)(X-2) ; {(x+1)+2}{(x+1)-2} ; (x+3)(x-1) ; end", 2)>
+    <InlineData("(x-1)²-4(x-1)", "X²-4X ; X(X-4) ; (x-1)(x-5) ; end", 1)>
+    <InlineData("(2x+2)²-4", "X²-4 ; (X+2)(X-2) ; {(2x+2)+2}{(2x+2)-2} ; (2x+4)(2x) ; 2x(2x+4) ; 4x(x+2) ; end", 3)>
     <InlineData("(a+b)x+(a+b)y", "Xx+Xy ; X(x+y) ; (a+b)(x+y) ; end", 1)>
     <InlineData("(x+2)(x+3)-2", "x²+5x+4 ; (x+1)(x+4) ; end", 1)>
     <InlineData("x²+3x+1", "end", 0)>
