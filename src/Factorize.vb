@@ -123,10 +123,10 @@ C25:
             End If
             If Course.Last = "FactorByReplace" Then
                 ' The substituted form is worth keeping if it fits a formula or has a common
-                ' factor other than -1. The course then ends with FactorByReplace, and GetCourse
-                ' returns through C2.
+                ' factor other than -1, unless it has a formula's shape that no formula factors.
+                ' The course then ends with FactorByReplace, and GetCourse returns through C2.
                 If IsFormulaStyle(Fm) = True Or (IsThereCommonFactor(Fm) And GetCommonFactor(Fm) <> "-1") Then
-                    GoTo C2
+                    If Not IsFormulaStyle(Fm) OrElse GetMethod(ArrangeToFormulaStyle(Fm)) <> "Non" Then GoTo C2
                 End If
             End If
         End If
@@ -163,11 +163,14 @@ C25:
                     MathFunction.CombineLikeTerms(Fm)
                     If IsThereCommonFactor(Fm) Then
                         Course.Add("GetCommonFactor")
+                        CF1 = GetCommonFactor(Fm)
                     End If
                     If IsFormulaStyle(Fm) Then
+                        Dim Arrange As Boolean = MustArrangeToFormulaStyle(Fm)
                         Fm = ArrangeToFormulaStyle(Fm)
                         Dim Method2 As String = GetMethod(Fm)
                         If Method2 <> "Non" Then
+                            If Arrange Then Course.Add("MustArrangeToFormulaStyle")
                             Course.Add("Method" & Method2)
                         End If
                     End If
@@ -799,13 +802,15 @@ C2:
             VSS += VAR1
         Next VAR1
         Dim Kekka = ""
-        ' A bracket in x alone becomes X, and one in a alone becomes A. With several letters, A is
-        ' used when x is among them and X otherwise.
+        ' A bracket in x alone becomes X, one in a alone becomes A, and one in another letter
+        ' alone becomes X. With several letters, A is used when x is among them and X otherwise.
         If VSS.Length = 1 Then
             If VSS = "x" Then
                 Kekka = "X"
             ElseIf VSS = "a" Then
                 Kekka = "A"
+            Else
+                Kekka = "X"
             End If
         Else
             If VSS.Contains("x") Then

@@ -66,7 +66,7 @@ Public Class InputControl
             Fm = Fm.Replace(Ptn, "X")
             If Fm.Contains("(") Then
                 n1 = Fm.IndexOf("(")
-                n2 = Fm.IndexOf(")")
+                n2 = Fm.IndexOf(")", n1)
                 Ptn = Fm.Substring(n1, (n2 - n1) + 1)
                 Fm = Fm.Replace(Ptn, "Y")
             End If

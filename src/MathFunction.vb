@@ -129,7 +129,7 @@ Module MathFunction
                 b = Fm.LastIndexOf("(", c - 1)
 
                 d = c + 1
-                Do Until d = Fm.Length OrElse Regex.IsMatch(Fm.Substring(d, 1), "[-+]")
+                Do Until d = Fm.Length OrElse Regex.IsMatch(Fm.Substring(d, 1), "[-+(]")
                     d += 1
                 Loop
 
@@ -583,11 +583,11 @@ Module MathFunction
                         Next
                         ' Replace rewrites every copy of the same letter and power at once.
                         Fm = Fm.Replace(s1 & Exp(b), s2)
-                    ElseIf Fm.Substring(Pos - 1, 1) = ")" Then
+                    ElseIf Fm.Substring(Pos - 1, 1) = ")" Or Fm.Substring(Pos - 1, 1) = "}" Then
 
-                        ' The group copied runs from the nearest "(" before the ")". For example,
-                        ' "(x+1)³" becomes "(x+1)(x+1)(x+1)".
-                        Dim _Pos As Integer = Fm.LastIndexOf("(", Pos - 1)
+                        ' The group copied runs from the nearest "(" before the ")", or "{" before
+                        ' the "}". For example, "(x+1)³" becomes "(x+1)(x+1)(x+1)".
+                        Dim _Pos As Integer = Fm.LastIndexOf(If(Fm.Substring(Pos - 1, 1) = ")", "(", "{"), Pos - 1)
 
                         Dim s1 As String = Fm.Substring(_Pos, Pos - _Pos)
                         Dim s2 As String = ""
@@ -596,6 +596,10 @@ Module MathFunction
                             s2 &= s1
                         Next
                         Fm = Fm.Replace(s1 & Exp(b), s2)
+                    ElseIf Regex.IsMatch(Fm.Substring(Pos - 1, 1), "[0-9]") Then
+                        ' A number's power is worked out, so "3²" becomes "9".
+                        Dim s1 As String = Regex.Match(Fm.Substring(0, Pos), "[0-9.]+$").Value
+                        Fm = Fm.Substring(0, Pos - s1.Length) & (Val(s1) ^ b).ToString & Fm.Substring(Pos + 1)
                     End If
                 End If
             Loop
@@ -681,9 +685,9 @@ Module MathFunction
     Public Function IsMonomial(ByVal Fm As String) As Boolean
         If (Not Fm.StartsWith("+")) AndAlso (Not Fm.StartsWith("-")) Then Fm = "+" & Fm
 
-        Dim reg As New Regex("[a-z0-9./]")
+        Dim reg As New Regex("[A-Za-z0-9./]")
         ' Only the signs of the terms should remain. For example, "-3x²y" leaves "-", while "x+1"
-        ' leaves "++". Any uppercase letter also remains.
+        ' leaves "++".
         Fm = reg.Replace(Fm, "")
 
         For i As Integer = 2 To 9

@@ -13,6 +13,12 @@ Public Class RulesTests
     <InlineData("(2x+2)²-4", "X²-4 ; (X+2)(X-2) ; {(2x+2)+2}{(2x+2)-2} ; (2x+4)(2x) ; 2x(2x+4) ; 4x(x+2) ; end", 3)>
     <InlineData("(a+b)x+(a+b)y", "Xx+Xy ; X(x+y) ; (a+b)(x+y) ; end", 1)>
     <InlineData("(x+2)(x+3)-2", "x²+5x+4 ; (x+1)(x+4) ; end", 1)>
+    <InlineData("(2x-2)²-4", "X²-4 ; (X+2)(X-2) ; {(2x-2)+2}{(2x-2)-2} ; (2x)(2x-4) ; 2x(2x-4) ; 4x(x-2) ; end", 3)>
+    <InlineData("(y+1)²-4", "X²-4 ; (X+2)(X-2) ; {(y+1)+2}{(y+1)-2} ; (y+3)(y-1) ; end", 2)>
+    <InlineData("4x²-3²", "(2x+3)(2x-3) ; end", 0)>
+    <InlineData("(x+1)x(x+2)", "x³+3x²+2x ; x(x²+3x+2) ; x(x+1)(x+2) ; end", 1)>
+    <InlineData("1+(x+1)²+x", "2+x²+3x ; x²+3x+2 ; (x+1)(x+2) ; end", 1)>
+    <InlineData("(x+1)²+3(x+1)+1", "end", 0)>
     <InlineData("x²+3x+1", "end", 0)>
     Sub Factorize_TakesEachCourse(Fm As String, Steps As String, HelpTimes As Integer)
         Dim F As New Factorize(Fm)
@@ -43,6 +49,7 @@ Public Class RulesTests
     <InlineData("2x(a+b)", "因数分解の問題として、適切ではありません。")>
     <InlineData("X²+1", "変数を小文字にしてください。")>
     <InlineData("(a+b)+(c+d)x+(e+f)y", "(　)が３組以上の因数分解はできません。")>
+    <InlineData("((a+b)+c)+(d+e)", "(　)が３組以上の因数分解はできません。")>
     <InlineData("x²", "項が１つしかありません。")>
     <InlineData("x³+x²+x+1", "項は3項までです。")>
     <InlineData("x²+2x+3x", "同類項があります。まとめてから入力してください。")>
@@ -73,4 +80,5 @@ Public Class RulesTests
         F.BtnJudge.PerformClick()
         Assert.Equal("     答　(-1+x)(x+3)", Lines(F, "Process").Last)
     End Sub
+
 End Class
