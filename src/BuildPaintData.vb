@@ -304,7 +304,7 @@ Public Class BuildPaintData
     ''' match would otherwise get "!!".
     ''' </summary>
     Private Function InsertPrefix(Line As String) As String
-        Dim RP As New Regex("\([^)]+?/[^(]+?\)")
+        Dim RP As New Regex("(?<!R)\([^)]+?/[^(]+?\)")
         Dim MC As MatchCollection = RP.Matches(Line)
         Dim sTx As New List(Of String)
         For Each Mt As Match In MC
@@ -386,9 +386,8 @@ Public Class BuildPaintData
         For Cnt As Integer = 0 To Line.Length - 1
             Dim Ltr As String = Line.Substring(Cnt, 1)
             Dim wPitch As Single
-            ' Only "B" to "W" are looked up as placeholders; other characters are measured with
-            ' Pitch.
-            If AscW(Ltr) > 65 AndAlso AscW(Ltr) < 88 Then
+            ' Only the placeholder keys are looked up; other characters are measured with Pitch.
+            If DicKey.Contains(Ltr) Then
                 Dim index As Integer = DicKey.IndexOf(Ltr)
                 wPitch = DicVal_fl(index)
             Else
@@ -855,7 +854,7 @@ Public Class BuildPaintData
             If Not rightUp.Contains("r") Then
                 Exit While
             End If
-            ABtn = 1
+            ABtn = 0
         End While
         If Not Line = "" Then
             Part_L = Part_L & InsertBasicData(Line, Col, xL, YL)
@@ -881,14 +880,13 @@ Public Class BuildPaintData
                 Dim bmp As New Bitmap(100, 100)
                 Dim g As Graphics = Graphics.FromImage(bmp)
                 Dim wFont As Font
+                Dim fcoll As New PrivateFontCollection()
                 'Microsoft YaHei,Meiryo(メイリオ）,Yu Gothic(游ゴシック),Kozuka Gothic Pr6N,Hiragino Kaku Gothic Pro,
                 If AscW(Ltr) > 256 Then
                     wFont = New Font("メイリオ", 10)
                 Else
-                    Using fcoll As New PrivateFontCollection()
-                        fcoll.AddFontFile(Application.StartupPath & "\Parts\MathAppli.ttf")
-                        wFont = New Font(fcoll.Families(0), 12.5)
-                    End Using
+                    fcoll.AddFontFile(Application.StartupPath & "\Parts\MathAppli.ttf")
+                    wFont = New Font(fcoll.Families(0), 12.5)
                 End If
                 ' GenericTypographic leaves trailing spaces out of the measure, so a lone
                 ' ideographic space would measure 0; "あ" is measured in its place to get a full
@@ -899,6 +897,11 @@ Public Class BuildPaintData
                 Dim swidth As Integer = 1000
                 Dim sise As SizeF = g.MeasureString(Ltr, wFont, swidth, sf)
                 Peech = sise.Width
+                wFont.Dispose()
+                fcoll.Dispose()
+                sf.Dispose()
+                g.Dispose()
+                bmp.Dispose()
                 ' Rounds to 0.1 and adds 1. Example: 7.34 → 73 → 7.3 → 8.3. The conversion to
                 ' Integer rounds halves to even.
                 Peech = Peech * 10

@@ -62,8 +62,9 @@ Public Class FactorizeSheet
             End If
         Next
 
-        ' MaxX and MaxCnt hold the right and bottom edges; the 15 margin is added on both sides.
-        Me.ClientSize = New Size(Lft * 2 + MaxX, Top * 2 + MaxCnt)
+        ' MaxX and MaxCnt hold the right and bottom edges, which already include the left and top
+        ' margin of 15; the same margin is added on the right and at the bottom.
+        Me.ClientSize = New Size(Lft + MaxX, Top + MaxCnt)
         For Each lbl As Windows.Forms.Label In lbls
             AddHandler lbl.Click, AddressOf lbl_Click
         Next

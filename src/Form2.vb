@@ -130,12 +130,31 @@ Public Class Form2
         Lst_Fm.RemoveAt(0)
         Lst_Ans.RemoveAt(0)
 
-        ' The typed number is the 1-based row header shown by Button1.
-        Dim Num As Integer = CInt(TxtFmN.Text) - 1
+        ' The typed number is the 1-based row header shown by Button1; any other text is ignored.
+        Dim Num As Integer
+        If Not Integer.TryParse(TxtFmN.Text, Num) OrElse Num < 1 OrElse Num > Lst_Fm.Count Then Exit Sub
+        Num -= 1
 
         Dim Fm As String = Lst_Fm(Num)
 
-        Dim Fmo As New Factorize(Fm)
+        ' The row meets the gates of Button1 first; a failed gate lists its messages instead.
+        Dim FmObj As New IsOKAsFormula(Fm)
+        If Not FmObj.ResultIsCorrect Then
+            TxtAdv.Text = String.Join(vbCrLf, FmObj.ResultErrorMessage)
+            Exit Sub
+        End If
+        Dim Obj As New InputControl(Fm)
+        If Not Obj.ResultPermit Then
+            TxtAdv.Text = String.Join(vbCrLf, Obj.ResultMessage)
+            Exit Sub
+        End If
+        Dim Fmo As Factorize
+        Try
+            Fmo = New Factorize(Fm)
+        Catch ex As Exception
+            TxtAdv.Text = ex.Message
+            Exit Sub
+        End Try
 
         Dim Advs As String() = Fmo.ResultAdv
         Dim Anss As String() = Fmo.ResultRightAns

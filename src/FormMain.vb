@@ -27,6 +27,7 @@ Public Class FormMain
 
     'MyFont
     Dim MyFont As Drawing.Font
+    Dim BaseFont As New PrivateFontCollection
     Const MyF As String = "MyF"
     Const MeF As String = "MeF"
     'BrushColor
@@ -61,12 +62,9 @@ Public Class FormMain
         Dim BtnHeight As Integer = 30
 
         'Fonts
-        Dim BaseFont As New PrivateFontCollection
         BaseFont.AddFontFile(Application.StartupPath & "\Parts\" & BaseFontName)
-        ' LFH + 1.5 = 12.5 pt. The font is created before the collection is disposed.
+        ' LFH + 1.5 = 12.5 pt. The font needs the collection, which is disposed when the form closes.
         Dim BFont As New Drawing.Font(BaseFont.Families(0), LFH + 1.5) '12.5
-
-        BaseFont.Dispose()
 
         With LblExpression
             .Location = New Drawing.Point(Gp1, MenuStrip1.Location.Y + MenuStrip1.Height + Gp1)
@@ -417,6 +415,7 @@ L0:
         Next
         FontCollection.Dispose()
         MyFont.Dispose()
+        MeiriaFont.Dispose()
     End Sub
 
     Private Sub PicAdvice_Paint(sender As Object, e As PaintEventArgs) Handles PicAdvice.Paint
@@ -489,6 +488,7 @@ L0:
         Next
         FontCollection.Dispose()
         MyFont.Dispose()
+        MeiriaFont.Dispose()
     End Sub
 
     'PicxxxxData を用いて、 Picture 世界の高さを決める
@@ -587,7 +587,7 @@ L0:
     End Sub
 
     Private Sub 閉じるCToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 閉じるCToolStripMenuItem.Click
-        End
+        Close()
     End Sub
 
     Private Sub ManualMToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 操作説明MToolStripMenuItem.Click
@@ -848,7 +848,7 @@ L0:
                 '    MAr(1) = 答数式（複雑）の真ん中の分母部分
                 '    MAr(2) = 答数式（複雑）の終わりの分子部分
 
-                If Ar(0) = MAr(0) And Ar(1) = MAr(2) And Ar(2) = MAr(1) And MAr(3) = "" Then
+                If MAr.Length = Ar.Length AndAlso (Ar(0) = MAr(0) And Ar(1) = MAr(2) And Ar(2) = MAr(1) And MAr(3) = "") Then
                     Mch = True
                 Else
                     Mch = False
@@ -884,9 +884,9 @@ L0:
                             Dim MAr As String() = FmIntoBracket(MyAns, "(")
                             Ar(1) = MathFunction.DescendingOrder(Ar(1))
                             MAr(1) = MathFunction.DescendingOrder(MAr(1))
-                            If Ar(0) = MAr(0) And
+                            If MAr.Length = Ar.Length AndAlso (Ar(0) = MAr(0) And
                             Ar(1) = MAr(1) And
-                            Ar(2) = MAr(2) Then
+                            Ar(2) = MAr(2)) Then
                                 Mch = True
                             Else
                                 Mch = False
@@ -905,8 +905,8 @@ L0:
                                 ' VB's And binds tighter than Or, so this accepts the two
                                 ' bracketed factors in either order. Ar(3) is whatever follows the
                                 ' last ")": "(x+1)(x-2)²" splits to {"", "x+1", "x-2", "²"}.
-                                If Ar(0) = MAr(0) And
-                                (Ar(1) = MAr(1) And Ar(2) = MAr(2) Or Ar(1) = MAr(2) And Ar(2) = MAr(1)) And Ar(3) = MAr(3) Then
+                                If MAr.Length = Ar.Length AndAlso (Ar(0) = MAr(0) And
+                                (Ar(1) = MAr(1) And Ar(2) = MAr(2) Or Ar(1) = MAr(2) And Ar(2) = MAr(1)) And Ar(3) = MAr(3)) Then
                                     Mch = True
                                 Else
                                     Mch = False
@@ -1130,6 +1130,7 @@ L0:
 
         My.Settings.Left = Left
         My.Settings.Top = Top
+        BaseFont.Dispose()
 
         Dim MyPrc As System.Diagnostics.Process = Nothing
         Dim Prcs As System.Diagnostics.Process()

@@ -14,6 +14,15 @@ Public Class Form2Tests
         Raise(F.TxtFmN, "OnPreviewKeyDown", New PreviewKeyDownEventArgs(Keys.Enter))
         Assert.Equal({"(x+1)²-4", "", "[0]X²-4", "[1](X+2)(X-2)", "[2]{(x+1)+2}{(x+1)-2}", "[3](x+3)(x-1)", "[4]end", ""}, F.TxtRightAns.Lines)
         Assert.StartsWith("[0]x+1をXと置いて式を作ります。", F.TxtAdv.Text)
+
+        F.TxtFmN.Text = "10"
+        F.Button2.PerformClick()
+        Assert.Equal("「+」が式の終わりにあります。", F.TxtAdv.Text)
+        For Each Wrong In {"x", "0", "13"}
+            F.TxtFmN.Text = Wrong
+            F.Button2.PerformClick()
+            Assert.Equal("", F.TxtAdv.Text & F.TxtRightAns.Text)
+        Next
         F.Close()
     End Sub
 End Class

@@ -57,6 +57,9 @@ Public Class FormMainTests
         F.TxtMyAns.Text = ""
         F.BtnJudge.PerformClick()
         Assert.Equal("式を入れてください。", Tip(F))
+        F.TxtMyAns.Text = "2(x²+5x+6"
+        F.BtnJudge.PerformClick()
+        Assert.Equal("2(x²+5x+6　は、まちがいです。", Tip(F))
         F.TxtMyAns.Text = "2(x²+5x+5)"
         F.BtnJudge.PerformClick()
         Assert.Equal("2(x²+5x+5)　は、まちがいです。", Tip(F))

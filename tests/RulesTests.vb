@@ -68,6 +68,9 @@ Public Class RulesTests
         F.BtnStart.PerformClick()
         For Each Answer In {"X²-4", "(X-2)(X+2)", "{(x+1)-2}{(x+1)+2}"}
             F.BtnNext.PerformClick()
+            F.TxtMyAns.Text = Answer.Remove(Answer.Length - 1)
+            F.BtnJudge.PerformClick()
+            Assert.Equal(F.TxtMyAns.Text & "　は、まちがいです。", Tip(F))
             F.TxtMyAns.Text = Answer
             F.BtnJudge.PerformClick()
             Assert.Equal(" =" & Answer, Lines(F, "Process").Last)
@@ -81,4 +84,12 @@ Public Class RulesTests
         Assert.Equal("     答　(-1+x)(x+3)", Lines(F, "Process").Last)
     End Sub
 
+    <Fact>
+    Sub BuildPaintData_DrawsRootsFractionsAndCapitals()
+        Dim F = Main()
+        Dim Glyphs = Function(Line As String, Pic As PictureBox) New BuildPaintData(New List(Of String) From {Line}, Pic).Result(0).Split("#"c).Select(Function(R) R.Split("@"c)(0)).ToArray
+        Assert.Equal(2, Glyphs("r[2]r[3]", F.PicProcess).Count(Function(G) G = "¡"))
+        Assert.Contains("¬", Glyphs("r(3/4)²", F.PicProcess))
+        Assert.Contains("B", Glyphs("Bの値", F.PicAdvice))
+    End Sub
 End Class
