@@ -12,6 +12,7 @@ Module MathFunction
 
     '項ではじめの「+1」を消すと項の掛け合わせが分かりにくくなってしまうので、入力された多項式を復元する
     Public Sub Restore(ByRef Fm As String)
+        If Fm = "" Then Exit Sub
         Dim Var() As String = UsingVarChar(Fm)
 
         '----------------------------------------------------------------------------------------------------------------
@@ -600,6 +601,9 @@ Module MathFunction
                         ' A number's power is worked out, so "3²" becomes "9".
                         Dim s1 As String = Regex.Match(Fm.Substring(0, Pos), "[0-9.]+$").Value
                         Fm = Fm.Substring(0, Pos - s1.Length) & (Val(s1) ^ b).ToString & Fm.Substring(Pos + 1)
+                    Else
+                        ' A power after a sign or "(" has nothing to copy and is left as it is.
+                        Exit Do
                     End If
                 End If
             Loop

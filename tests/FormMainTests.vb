@@ -57,9 +57,11 @@ Public Class FormMainTests
         F.TxtMyAns.Text = ""
         F.BtnJudge.PerformClick()
         Assert.Equal("式を入れてください。", Tip(F))
-        F.TxtMyAns.Text = "2(x²+5x+6"
-        F.BtnJudge.PerformClick()
-        Assert.Equal("2(x²+5x+6　は、まちがいです。", Tip(F))
+        For Each Unfinished In {"2(x²+5x+6", "2()", "2(x+²)"}
+            F.TxtMyAns.Text = Unfinished
+            F.BtnJudge.PerformClick()
+            Assert.Equal(Unfinished & "　は、まちがいです。", Tip(F))
+        Next
         F.TxtMyAns.Text = "2(x²+5x+5)"
         F.BtnJudge.PerformClick()
         Assert.Equal("2(x²+5x+5)　は、まちがいです。", Tip(F))
