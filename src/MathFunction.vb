@@ -602,7 +602,7 @@ Module MathFunction
                         Dim s1 As String = Regex.Match(Fm.Substring(0, Pos), "[0-9.]+$").Value
                         Fm = Fm.Substring(0, Pos - s1.Length) & (Val(s1) ^ b).ToString & Fm.Substring(Pos + 1)
                     Else
-                        ' A power after a sign or "(" has nothing to copy and is left as it is.
+                        ' A power after any other character, such as a sign, has nothing to copy and is left as it is.
                         Exit Do
                     End If
                 End If
