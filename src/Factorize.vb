@@ -58,7 +58,7 @@ Public Class Factorize
                 Case "DistributiveLaw"
                     InstructDistributiveLaw(Fm)
                 Case "CannotFactor"
-                    GoTo C25
+                    GoTo CannotFactor
             End Select
             ' Every other course step stores the current form, with the common factor, as its
             ' expected answer.
@@ -83,7 +83,7 @@ Public Class Factorize
         ' division, so five answers give 2.
         HelpTimes = HelpTimes \ 2
         Exit Sub
-C25:
+CannotFactor:
         Adv(0) = "因数分解はできません！"
         RightAns(0) = "end"
         ' Cannot-factor results hold a single entry, at index 0.
@@ -124,9 +124,9 @@ C25:
             If Course.Last = "FactorByReplace" Then
                 ' The substituted form is worth keeping if it fits a formula or has a common
                 ' factor other than -1, unless it has a formula's shape that no formula factors.
-                ' The course then ends with FactorByReplace, and GetCourse returns through C2.
+                ' The course then ends with FactorByReplace, and GetCourse returns through TrimCourse.
                 If IsFormulaStyle(Fm) = True Or (IsThereCommonFactor(Fm) And GetCommonFactor(Fm) <> "-1") Then
-                    If Not IsFormulaStyle(Fm) OrElse GetMethod(ArrangeToFormulaStyle(Fm)) <> "Non" Then GoTo C2
+                    If Not IsFormulaStyle(Fm) OrElse GetMethod(ArrangeToFormulaStyle(Fm)) <> "Non" Then GoTo TrimCourse
                 End If
             End If
         End If
@@ -186,7 +186,7 @@ C25:
                 End If
             End If
         End If
-C2:
+TrimCourse:
         ' A cannot-factor course keeps only that entry. Otherwise the "Start" marker is dropped.
         If Course.Last = "CannotFactor" Then
             Course.Clear()
@@ -625,8 +625,8 @@ C2:
                 Dim LCo As Integer = MathFunction.CoTrim(Elm(1))
                 ' There is no middle term, so b is 0 and the discriminant reduces to -4ac. A
                 ' square value means a difference of squares.
-                Dim Kobetu As Integer = -4 * FCo * LCo
-                If IsSquareNumber(Kobetu) Then
+                Dim Discriminant As Integer = -4 * FCo * LCo
+                If IsSquareNumber(Discriminant) Then
                     MethodNum = "4"
                 Else
                     MethodNum = "Non"
@@ -638,8 +638,8 @@ C2:
                 ' This is the discriminant b²-4ac. Zero means a perfect square, whose sign of b
                 ' picks formula 2 or 3. A positive perfect square means integer factors exist:
                 ' x²+5x+6 gives 25-24=1. A negative value or a non-square cannot be factored.
-                Dim Kobetu As Integer = MCo ^ 2 - 4 * FCo * LCo
-                Select Case Kobetu
+                Dim Discriminant As Integer = MCo ^ 2 - 4 * FCo * LCo
+                Select Case Discriminant
                     Case = 0
                         If MCo > 0 Then
                             MethodNum = "2"
@@ -647,7 +647,7 @@ C2:
                             MethodNum = "3"
                         End If
                     Case > 0
-                        If IsSquareNumber(Kobetu) Then
+                        If IsSquareNumber(Discriminant) Then
                             If CanFactorByMethod1(Fm) Then
                                 MethodNum = "1"
                             Else
@@ -840,7 +840,7 @@ C2:
         If Not Term.Contains("/") And Not Term.Contains(".") Then
             J1 = SQRI(P)
             If J1 = "" Then
-                GoTo C3
+                GoTo ReturnRoot
             End If
         End If
         If Term.Contains("/") And Not Term.Contains(".") Then
@@ -849,13 +849,13 @@ C2:
             Dim D As String = P.Substring(j + 1)
             J1 = SQRF(N & "/" & D)
             If J1 = "" Then
-                GoTo C3
+                GoTo ReturnRoot
             End If
         End If
         If Not Term.Contains("/") And Term.Contains(".") Then
             J1 = SQRD(P)
             If J1 = "" Then
-                GoTo C3
+                GoTo ReturnRoot
             End If
         End If
         Dim J2 As String = ""
@@ -863,11 +863,11 @@ C2:
             J2 = SQRV(V1)
             If J2 = "" Then
                 J1 = ""
-                GoTo C3
+                GoTo ReturnRoot
             End If
         End If
         J1 += J2
-C3:
+ReturnRoot:
         Return J1
     End Function
     Private Function SQRI(N As String) As String

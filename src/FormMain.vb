@@ -183,9 +183,9 @@ Public Class FormMain
 
         Err = False
 
-        ' Any runtime error from here on goes to L0. L0 resets the form and sets Err, which
-        ' TxtEq_PreviewKeyDown and BtnNext_Click check.
-        On Error GoTo L0
+        ' Any runtime error from here on goes to ErrorHandler, which resets the form and sets Err,
+        ' which TxtEq_PreviewKeyDown and BtnNext_Click check.
+        On Error GoTo ErrorHandler
 
         MyEq = Trim(TxtEq.Text)
 
@@ -267,7 +267,7 @@ Public Class FormMain
 
         Exit Sub
 
-L0:
+ErrorHandler:
         BtnNext.Enabled = False
 
         Dim ErrMsg As String
