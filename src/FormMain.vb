@@ -177,7 +177,7 @@ Public Class FormMain
         Dim MyMsg As String
         Dim InCntrl As InputControl
         Dim Mst As Factorize
-        Dim OddEvenErrorMsg As String
+        Dim InputErrorMsg As String
         Dim MsgResult As Boolean
         Dim Builder As BuildPaintData
 
@@ -215,19 +215,19 @@ Public Class FormMain
             End If
         End If
 
-        '数式が奇数か偶数かを判断する、奇数の時は true が戻り、偶数の時は false が戻る
+        '入力規制に合うかを判断する、合う時は ResultPermit が true を返す
         InCntrl = New InputControl(MyEq)
 
         If Not InCntrl.ResultPermit Then
             '正しくない場合はエラーメッセージを出し、終える
-            OddEvenErrorMsg = ""
+            InputErrorMsg = ""
 
             For Each ShowMsg As String In InCntrl.ResultMessage
-                OddEvenErrorMsg = OddEvenErrorMsg & ShowMsg & vbCrLf
+                InputErrorMsg = InputErrorMsg & ShowMsg & vbCrLf
             Next
 
-            OddEvenErrorMsg = OddEvenErrorMsg & "もう一度式を入れ直してください。"
-            MsgResult = MessageBoxShowResult(OddEvenErrorMsg)
+            InputErrorMsg = InputErrorMsg & "もう一度式を入れ直してください。"
+            MsgResult = MessageBoxShowResult(InputErrorMsg)
 
             If MsgResult Then
                 Reset()
@@ -499,7 +499,7 @@ ErrorHandler:
         Dim LastLineLastString As String() = LastLinePaintData.Last.Split("@"c) 'ある行の最後の文字列
         ' Reads the y field of the last item on the last line, then adds room below it. Example: y
         ' 300 gives a world height of 355.
-        WorldHeight = CSng(LastLineLastString(4)) + 11 + 22 + 22
+        WorldHeight = CSng(LastLineLastString(4)) + LFH + LFU + LFU
         Return WorldHeight
     End Function
 
@@ -590,9 +590,8 @@ ErrorHandler:
         Close()
     End Sub
 
-    Private Sub ManualMToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 操作説明MToolStripMenuItem.Click
-        Dim MtPrc As System.Diagnostics.Process
-        MtPrc = System.Diagnostics.Process.Start(Application.StartupPath & "\Parts\因数分解指南操作説明書.pdf")
+    Private Sub 操作説明MToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 操作説明MToolStripMenuItem.Click
+        System.Diagnostics.Process.Start(Application.StartupPath & "\Parts\因数分解指南操作説明書.pdf")
     End Sub
 
     Private Sub バージョン情報AToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles バージョン情報AToolStripMenuItem.Click
@@ -942,9 +941,7 @@ ErrorHandler:
         Fm = Fm.Replace(Open, ",")
         Fm = Fm.Replace(Close, ",")
 
-        Dim Ar2() As String = Fm.Split(","c)
-
-        Return Ar2
+        Return Fm.Split(","c)
     End Function
 
     Private Sub TxtMyAns_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles TxtMyAns.PreviewKeyDown
@@ -1045,7 +1042,7 @@ ErrorHandler:
         Next
         ' Example: last x 120 and y 200 give an underline 134.3 long, drawn at y 222.
         KotaeLineMeasure = KotaeLineWidth + 14.3
-        KotaeLineYL = KotaeLineYP + 22
+        KotaeLineYL = KotaeLineYP + LFU
 
         ' The answer was built once only to measure it. It is rebuilt indented by five spaces, and
         ' the stored measurements still apply.
@@ -1188,8 +1185,7 @@ ErrorHandler:
         MeY = Me.Top + Me.Height
         ' Passes the form's left edge and bottom edge as "x,y".
         Dim Para As String = MeX & "," & MeY
-        Dim MyPrc As System.Diagnostics.Process
-        MyPrc = System.Diagnostics.Process.Start(Application.StartupPath & "\Parts\SKFct.exe", Para)
+        System.Diagnostics.Process.Start(Application.StartupPath & "\Parts\SKFct.exe", Para)
     End Sub
 
     Private Sub 問題シートPToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 問題シートPToolStripMenuItem.Click
