@@ -129,8 +129,7 @@ Public Class BuildPaintData
                     YL += LFU
                 End If
             End If
-            Dim Newline As String = InsertData(Line)
-            Data.Add(Newline)
+            Data.Add(InsertData(Line))
         Next
     End Sub
     Private Function CutInVbCr(Sentence As List(Of String)) As List(Of String)
@@ -356,11 +355,11 @@ Public Class BuildPaintData
             Dim Spc As Single = 0
             Dim LTrSpc As String = ""
             For Each M As String In MArr
-                Dim BasePress As String() = M.Split("@")
-                Dim Spc1 As Single = BasePress(3)
+                Dim Fields As String() = M.Split("@")
+                Dim Spc1 As Single = Fields(3)
                 If Spc1 > Spc Then
                     Spc = Spc1
-                    LTrSpc = BasePress(0)
+                    LTrSpc = Fields(0)
                 End If
             Next
             Spc += Pitch(LTrSpc)
@@ -430,7 +429,6 @@ Public Class BuildPaintData
         Dim Part_L As String = ""
         Dim Col As String = Blk
         Dim xL As Single = 0
-        Dim VarForm = ""
         ' "%" raises this line by LFH. YL is a field, so the shift carries to every later line.
         If Line.StartsWith("%") Then
             YL -= LFH
@@ -499,8 +497,7 @@ Public Class BuildPaintData
                 Dim fCnt As Integer = 0
                 For Each Mojiretu As Char In MbrGrk
                     Part_L &= BRB & "@"
-                    VarForm = MyF
-                    Part_L &= VarForm & "@"
+                    Part_L &= MyF & "@"
                     Part_L &= Col & "@"
                     Part_L &= xL.ToString & "@"
                     Part_L &= (YL - LFH).ToString & "#"
@@ -517,8 +514,7 @@ Public Class BuildPaintData
                 fCnt = 0
                 For Each Mojiretu As Char In SlBar
                     Part_L &= Mojiretu & "@"
-                    VarForm = MyF
-                    Part_L &= VarForm & "@"
+                    Part_L &= MyF & "@"
                     Part_L &= Col & "@"
                     Part_L &= xL.ToString & "@"
                     Part_L &= YL.ToString & "#"
@@ -575,8 +571,7 @@ Public Class BuildPaintData
                 Dim fCnt As Integer = 0
                 For Each Mojiretu As Char In MbrGrk
                     Part_L &= BRB & "@"
-                    VarForm = MyF
-                    Part_L &= VarForm & "@"
+                    Part_L &= MyF & "@"
                     Part_L &= Col & "@"
                     Part_L &= xL.ToString & "@"
                     Part_L &= (YL - LFH).ToString & "#"
@@ -606,8 +601,7 @@ Public Class BuildPaintData
                 fCnt = 0
                 For Each Mojiretu As Char In SlBar
                     Part_L &= Mojiretu & "@"
-                    VarForm = MyF
-                    Part_L &= VarForm & "@"
+                    Part_L &= MyF & "@"
                     Part_L &= Col & "@"
                     Part_L &= xL.ToString & "@"
                     Part_L &= YL.ToString & "#"
@@ -665,8 +659,8 @@ Public Class BuildPaintData
                 For Each Fg As String In SNmKAZ
                     Part_L &= Fg
                 Next
-                Dim Speeitum() As Char = {"+"c, "-"c}
-                Dim LastKazu As String() = FractionNumerator.Split(Speeitum)
+                Dim Signs() As Char = {"+"c, "-"c}
+                Dim LastKazu As String() = FractionNumerator.Split(Signs)
                 Dim FgKAZSltIndx As Integer = 0
                 ' If the group ends with a bracketed fraction, the closing bracket goes after the
                 ' last RBar, because the denominator's last digit can end short of the bar.
@@ -708,16 +702,14 @@ Public Class BuildPaintData
                 Dim BrIndex As Integer = Fraction_Root.IndexOf("[")
                 Dim SlIndex As Integer = Fraction_Root.IndexOf("/")
                 Dim UpKAZ As String = Fraction_Root.Substring(BrIndex + 1, SlIndex - BrIndex - 1)
-                Dim UpKAZ2 As String = UpKAZ
                 ' Colour codes and root braces are dropped from the length that sizes the bar,
                 ' since they take no width.
                 Dim exp As New Regex("[ðñòóôõ{}]")
-                UpKAZ2 = exp.Replace(UpKAZ, "")
+                Dim UpKAZ2 As String = exp.Replace(UpKAZ, "")
                 BrIndex = Fraction_Root.IndexOf("/", BrIndex)
                 SlIndex = Fraction_Root.IndexOf("]", BrIndex)
                 Dim LOKAZ As String = Fraction_Root.Substring(BrIndex + 1, SlIndex - BrIndex - 1)
-                Dim LOKAZ2 As String = LOKAZ
-                LOKAZ2 = exp.Replace(LOKAZ, "")
+                Dim LOKAZ2 As String = exp.Replace(LOKAZ, "")
                 Dim SlBar As String = MBar.PadRight(Math.Max(UpKAZ2.Length, LOKAZ2.Length), MBar)
                 SlBar = LBar & SlBar & RBar
                 Dim XShft As Single() = FractionXLocation(Fraction_Root)
@@ -739,8 +731,7 @@ Public Class BuildPaintData
                 Dim xLz As Single
                 For Each Mojiretu As Char In SlBar
                     Part_L &= Mojiretu & "@"
-                    VarForm = MyF
-                    Part_L &= VarForm & "@"
+                    Part_L &= MyF & "@"
                     Part_L &= Col & "@"
                     Part_L &= xL.ToString & "@"
                     Part_L &= YL.ToString & "#"
@@ -794,7 +785,7 @@ Public Class BuildPaintData
         Dim VarForm As String = ""
         For Each Ltr As String In Line
             Dim Selected As String = SelectColor(Ltr)
-            If {"ð", "ñ", "ò", "ó", "ô", "õ"}.Any(Function(t) t = Selected) Then
+            If {Blk, Gry, Blu, Red, Grn, Yel}.Any(Function(t) t = Selected) Then
                 Col = Selected
             Else
                 If Ltr = EqSp Then
@@ -831,8 +822,8 @@ Public Class BuildPaintData
             If Line.Substring(ABtn + 1, 1) = "{" Then
                 Index1 = Line.IndexOf("}", ABtn)
                 If ABtn = 0 Then leftUp = "" Else leftUp = Line.Substring(0, ABtn)
-                Dim RoundBee As String = Line.Substring(ABtn, Index1 - ABtn + 1)
-                midUp = RoundBee.Substring(2, RoundBee.Length - 3)
+                Dim RootToken As String = Line.Substring(ABtn, Index1 - ABtn + 1)
+                midUp = RootToken.Substring(2, RootToken.Length - 3)
                 If Index1 = Line.Length - 1 Then rightUp = "" Else rightUp = Line.Substring(Index1 + 1)
             End If
             Part_L = Part_L & InsertBasicData(leftUp, Col, xL, YL)
@@ -868,13 +859,13 @@ Public Class BuildPaintData
     Private Function Pitch(Ltr As String) As Single
         Dim Peech As Single
         Select Case Ltr
-            Case "ð", "ñ", "ò", "ó", "ô", "õ", vbCr
+            Case Blk, Gry, Blu, Red, Grn, Yel, vbCr
                 Peech = 0
             Case EqSp, EqAlign
                 Peech = 0
             Case " "
                 Peech = 10
-            Case "¦"
+            Case RBar
                 Peech = 9.2
             Case Else
                 Dim bmp As New Bitmap(100, 100)
@@ -885,7 +876,7 @@ Public Class BuildPaintData
                 If AscW(Ltr) > 256 Then
                     wFont = New Font("メイリオ", 10)
                 Else
-                    fcoll.AddFontFile(Application.StartupPath & "\Parts\MathAppli.ttf")
+                    fcoll.AddFontFile(Application.StartupPath & "\Parts\" & BaseFontName)
                     wFont = New Font(fcoll.Families(0), 12.5)
                 End If
                 ' GenericTypographic leaves trailing spaces out of the measure, so a lone
