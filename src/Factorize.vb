@@ -743,8 +743,7 @@ TrimCourse:
                 Next i20
             End If
         Next j
-        Dim CF As String = CoCF & VarCF
-        Return CF
+        Return CoCF & VarCF
     End Function
     Private Function IsThereCommonFactor(Fm As String) As Boolean
         Dim CF As String = GetCommonFactor(Fm)
@@ -907,8 +906,7 @@ ReturnRoot:
             Dim D As Integer = MathFunction.DecimalDepth(Deci) \ 2
             ' The square root of the digits is scaled back by half the decimal places. "1.44"
             ' gives 12 and then 1.2, and "0.09" gives 3 and then 0.3.
-            Dim Kekka = (CInt(S) / 10 ^ D).ToString
-            Return Kekka
+            Return (CInt(S) / 10 ^ D).ToString
         End If
         Return ""
     End Function

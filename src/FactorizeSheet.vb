@@ -34,7 +34,7 @@ Public Class FactorizeSheet
         Next
         Dim Lft As Integer = 15                     '左上座標
         Dim Top As Integer = 15
-        Dim MaxCnt As Integer = 0           '表示的範囲
+        Dim MaxY As Integer = 0           '表示的範囲
         Dim MaxX As Integer = 0
         Dim StartX As Integer = Lft
         Dim StartY As Integer = Top
@@ -49,8 +49,8 @@ Public Class FactorizeSheet
             If lbls(i).Location.X + lbls(i).Width > MaxX Then
                 MaxX = lbls(i).Location.X + lbls(i).Width
             End If
-            If lbls(i).Location.Y + lbls(i).Height > MaxCnt Then
-                MaxCnt = lbls(i).Location.Y + lbls(i).Height
+            If lbls(i).Location.Y + lbls(i).Height > MaxY Then
+                MaxY = lbls(i).Location.Y + lbls(i).Height
             End If
             ' After the tenth entry, later entries start a second column at the top, offset past
             ' the widest label so far; a widest label of 120 puts it at X 190.
@@ -62,9 +62,9 @@ Public Class FactorizeSheet
             End If
         Next
 
-        ' MaxX and MaxCnt hold the right and bottom edges, which already include the left and top
+        ' MaxX and MaxY hold the right and bottom edges, which already include the left and top
         ' margin of 15; the same margin is added on the right and at the bottom.
-        Me.ClientSize = New Size(Lft + MaxX, Top + MaxCnt)
+        Me.ClientSize = New Size(Lft + MaxX, Top + MaxY)
         For Each lbl As Windows.Forms.Label In lbls
             AddHandler lbl.Click, AddressOf lbl_Click
         Next

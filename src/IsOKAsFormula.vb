@@ -121,11 +121,11 @@ Public Class IsOKAsFormula
             If R2.IsMatch(Fm) Then
                 Dim m As MatchCollection = R2.Matches(Fm)
                 IsCorrect = False
-                Dim MEssage As String = ""
+                Dim Message As String = ""
                 For Each v As Match In m
-                    MEssage &= "「" + v.Value + "」"
+                    Message &= "「" + v.Value + "」"
                 Next
-                ErrorMessage.Add(MEssage & "が不適切です。")
+                ErrorMessage.Add(Message & "が不適切です。")
             End If
         Next
 

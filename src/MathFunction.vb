@@ -625,8 +625,8 @@ Module MathFunction
         List.Sort()
 
         InOrder = ""
-        For Each Length As String In List
-            InOrder &= Length
+        For Each Letter As String In List
+            InOrder &= Letter
         Next
 
         InOrder = N & InOrder
