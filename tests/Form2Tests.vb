@@ -1,7 +1,7 @@
 Public Class Form2Tests
 
     <Fact>
-    Sub J13_ChecksTheSheetAndListsOneRow()
+    Sub ChecksTheSheetAndListsOneRow()
         Dim F = My.MyProject.Forms.Form2
         F.Show()
         F.Button1.PerformClick()

@@ -1,7 +1,7 @@
 Public Class FormMainTests
 
     <Fact>
-    Sub J1_OpensWhereItWasClosedWithTheHint()
+    Sub OpensWhereItWasClosedWithTheHint()
         Dim F = Main()
         F.Location = New Point(140, 120)
         F.Close()
@@ -13,7 +13,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J2_FiltersKeysAndChecksTheExpression()
+    Sub FiltersKeysAndChecksTheExpression()
         Dim F = Main()
         Dim Hat As New KeyPressEventArgs("^"c), Two As New KeyPressEventArgs("2"c), Capital As New KeyPressEventArgs("A"c)
         Raise(F.TxtEq, "OnKeyPress", Hat)
@@ -39,7 +39,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J3_StepsThroughAndJudges()
+    Sub StepsThroughAndJudges()
         Dim F = Main()
         F.TxtEq.Text = "2x²+10x+12"
         F.BtnStart.PerformClick()
@@ -78,7 +78,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J4_ThroughFillsTheStepAsOftenAsAllowed()
+    Sub ThroughFillsTheStepAsOftenAsAllowed()
         Dim F = Main()
         F.TxtEq.Text = "(x+1)²-4"
         F.BtnStart.PerformClick()
@@ -96,7 +96,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J5_F1ShowsTheWholeSolution()
+    Sub F1ShowsTheWholeSolution()
         Dim F = Main()
         F.TxtEq.Text = "x²+5x+6"
         Raise(F.TxtEq, "OnPreviewKeyDown", New PreviewKeyDownEventArgs(Keys.F1))
@@ -106,7 +106,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J6_SaysWhenItCannotFactor()
+    Sub SaysWhenItCannotFactor()
         Dim F = Main()
         F.TxtEq.Text = "x²+1"
         F.BtnStart.PerformClick()
@@ -116,7 +116,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J7_ScrollsBothPanes()
+    Sub ScrollsBothPanes()
         Dim F = Main()
         F.TxtEq.Text = "4+6(2x+2)+2(2x+2)²"
         Raise(F.TxtEq, "OnPreviewKeyDown", New PreviewKeyDownEventArgs(Keys.F1))
@@ -132,7 +132,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J8_AgainClearsTheWindow()
+    Sub AgainClearsTheWindow()
         Dim F = Main()
         F.TxtEq.Text = "x²+5x+6"
         Raise(F.TxtEq, "OnPreviewKeyDown", New PreviewKeyDownEventArgs(Keys.F1))
@@ -144,7 +144,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J9_SheetShowsTheProblemsAndCopiesOne()
+    Sub SheetShowsTheProblemsAndCopiesOne()
         Dim F = Main()
         F.問題シートPToolStripMenuItem.PerformClick()
         Dim Sheet = My.MyProject.Forms.FactorizeSheet
@@ -159,7 +159,7 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J10_StartsTheKeyboardAtTheBottomLeft()
+    Sub StartsTheKeyboardAtTheBottomLeft()
         Dim F = Main()
         F.ソフトウェアキーボードKToolStripMenuItem.PerformClick()
         Dim Args = "SKFct.exe" & vbNullChar & F.Left & "," & (F.Top + F.Height) & vbNullChar
@@ -174,13 +174,13 @@ Public Class FormMainTests
     End Sub
 
     <Fact>
-    Sub J11_TheManualShipsAsAPdf()
+    Sub TheManualShipsAsAPdf()
         Dim Manual = IO.File.ReadAllBytes(Application.StartupPath & "\Parts\因数分解指南操作説明書.pdf")
         Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(Manual, 0, 4))
     End Sub
 
     <Fact>
-    Sub J12_ShowsTheVersion()
+    Sub ShowsTheVersion()
         Dim F = Main()
         Dim About = CType(Modal(Sub() F.バージョン情報AToolStripMenuItem.PerformClick()), AboutBox1)
         Assert.EndsWith(" のバージョン情報", About.Text)
