@@ -7,7 +7,7 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class BuildPaintData
     ''' <summary>
-    ''' Baseline of the line being built. It is shared state: MakeArrangedSentense resets it to 0
+    ''' Baseline of the line being built. It is shared state: MakeArrangedSentence resets it to 0
     ''' and advances it, and a "%" line lowers it for itself and every later line.
     ''' </summary>
     Dim YL As Single = 100
@@ -54,7 +54,7 @@ Public Class BuildPaintData
     ''' and "*", not the symbols that replace them. The "@" and "#" separators are not affected.
     ''' </summary>
     Public Sub New(Sentence As List(Of String), PictureBox As PictureBox)
-        Call MakeArrangedSentense(Sentence, PictureBox)
+        Call MakeArrangedSentence(Sentence, PictureBox)
         For i As Integer = 0 To Data.Count - 1
             Dim weq As String = Data(i)
             weq = weq.Replace("\", PlusMinus)
@@ -82,7 +82,7 @@ Public Class BuildPaintData
     ''' longer treated as plain roots. ArrangeRoot runs before ArrangeFraction, whose plain case
     ''' accepts only digits, "r", "{" and "}" around the slash.
     ''' </summary>
-    Private Sub MakeArrangedSentense(Sentence As List(Of String), PictureBox As PictureBox)
+    Private Sub MakeArrangedSentence(Sentence As List(Of String), PictureBox As PictureBox)
         Dim NewSentence As New List(Of String)
         For Each Line In Sentence
             Dim wLine As String = Line
