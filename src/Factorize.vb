@@ -124,7 +124,8 @@ CannotFactor:
             If Course.Last = "FactorByReplace" Then
                 ' The substituted form is worth keeping if it fits a formula or has a common
                 ' factor other than -1, unless it has a formula's shape that no formula factors.
-                ' The course then ends with FactorByReplace, and GetCourse returns through TrimCourse.
+                ' The course then ends with FactorByReplace, and GetCourse returns through
+                ' TrimCourse.
                 If IsFormulaStyle(Fm) = True Or (IsThereCommonFactor(Fm) And GetCommonFactor(Fm) <> "-1") Then
                     If Not IsFormulaStyle(Fm) OrElse GetMethod(ArrangeToFormulaStyle(Fm)) <> "Non" Then GoTo TrimCourse
                 End If

@@ -183,7 +183,7 @@ Public Class FormMain
 
         Err = False
 
-        ' Any runtime error from here on goes to ErrorHandler, which resets the form and sets Err,
+        ' Any runtime error from here on goes to ErrorHandler. It resets the form and sets Err,
         ' which TxtEq_PreviewKeyDown and BtnNext_Click check.
         On Error GoTo ErrorHandler
 
